@@ -17,6 +17,9 @@ Public Class HugeIntegerService
 
     Private ReadOnly listener As New HttpListener()
 
+    ' Set before the listener closes. Mono's HttpListener may still say IsListening then.
+    Private stopped As Boolean
+
     ''' <summary>
     ''' The prefix ends in a slash, e.g. http://localhost:8765/hugeinteger/; the client then
     ''' calls hugeinteger.asmx below it.
@@ -33,15 +36,16 @@ Public Class HugeIntegerService
     End Sub
 
     Public Sub [Stop]()
+        Me.stopped = True
         Me.listener.Close()
     End Sub
 
     Private Sub Serve()
-        While Me.listener.IsListening
+        While Not Me.stopped
             Dim context As HttpListenerContext
             Try
                 context = Me.listener.GetContext()
-            Catch ex As Exception When Not Me.listener.IsListening
+            Catch ex As Exception When Me.stopped
                 ' Stop closed the listener while it waited.
                 Return
             End Try
