@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
@@ -6,7 +7,7 @@ Imports System.Web.Services.Protocols
 Imports Xunit
 
 ''' <summary>
-''' Starts the stand-in service once for the run, on this machine.
+''' Starts the stand-in service once for the run, at the address that example/App.config names.
 ''' </summary>
 Public Class StandInFixture
     Implements IDisposable
@@ -138,5 +139,22 @@ Public Class HugeIntegerTests
         Assert.True(done.WaitOne(TimeSpan.FromSeconds(30)))
         Assert.IsType(Of SoapException)(refused.Error)
         Assert.Throws(Of TargetInvocationException)(Function() refused.Result)
+    End Sub
+
+    <Fact>
+    Public Sub ExampleUsesTheEndpointItsConfigNames()
+        ' Tests run from tests/bin/<Configuration>/net48; the example is built beside them.
+        Dim output As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar))
+        Dim exe As String = Path.Combine(output.Parent.Parent.Parent.Parent.FullName, "example", "bin", output.Parent.Name, "net48", "Example.exe")
+        Dim start As New ProcessStartInfo("mono", """" & exe & """ " & First & " " & Second)
+        start.UseShellExecute = False
+        start.RedirectStandardOutput = True
+        Using run As Process = Process.Start(start)
+            Dim printed As String = run.StandardOutput.ReadToEnd()
+            run.WaitForExit()
+            Assert.Equal(0, run.ExitCode)
+            Assert.Contains("Endpoint: " & StandInFixture.Url, printed)
+            Assert.Contains("Add: " & Sum, printed)
+        End Using
     End Sub
 End Class
