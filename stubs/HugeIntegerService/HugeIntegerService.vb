@@ -3,7 +3,6 @@
 ' src/Reference.vb over SOAP 1.1, document/literal and wrapped, and computes them for real with
 ' System.Numerics.BigInteger. Nothing else of the real service is there.
 Imports System.Globalization
-Imports System.IO
 Imports System.Net
 Imports System.Numerics
 Imports System.Text
