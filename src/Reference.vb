@@ -45,7 +45,7 @@ Public Class HugeInteger
         ' in the config file without a rebuild.
         Me.Url = Global.HugeIntegerForWindows.com.brirador.test.My.MySettings.Default.HugeIntegerForWindows_com_brirador_test_HugeInteger
         If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
-            ' This goes through the shadowed setter, which sets the explicit flag to true. The
+            ' This goes through the shadowing setter, which sets the explicit flag to true. The
             ' next line must stay after it to reset the flag, or a later change to a remote
             ' Url would never switch credentials off.
             Me.UseDefaultCredentials = true
@@ -170,8 +170,7 @@ Public Class HugeInteger
     
     <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.brirador.com/Bigger", RequestNamespace:="http://www.brirador.com/", ResponseNamespace:="http://www.brirador.com/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
     Public Function Bigger(ByVal first As String, ByVal second As String) As Boolean
-        ' Returns the service's Boolean reply. Option Strict Off lets CType convert it from
-        ' Object.
+        ' Returns the service's Boolean reply, which CType converts from Object.
         Dim results() As Object = Me.Invoke("Bigger", New Object() {first, second})
         Return CType(results(0),Boolean)
     End Function
